@@ -17,22 +17,23 @@ Public Class SAFWebClient
     ''' download started.
     ''' </summary>
     Private Sub SAFWebClient_DownloadFileCompleted(sender As Object, e As AsyncCompletedEventArgs) Handles Me.DownloadFileCompleted
-        Me.DownloadCompleted = True
-
         Me.Cancelled = e.Cancelled
         If e.Error IsNot Nothing Then
             Me.LastError = e.Error.Message
         End If
+        ' Set last, so a caller polling it finds the outcome already in place.
+        Me.DownloadCompleted = True
     End Sub
 
     Private Sub SAFWebClient_DownloadStringCompleted(sender As Object, e As DownloadStringCompletedEventArgs) Handles Me.DownloadStringCompleted
-        Me.DownloadCompleted = True
-
         Me.Cancelled = e.Cancelled
         If e.Error IsNot Nothing Then
             Me.LastError = e.Error.Message
+        ElseIf Not e.Cancelled Then
+            ' e.Result throws after a failed or cancelled download.
+            Me.DownloadStringResult = e.Result
         End If
-        Me.DownloadStringResult = e.Result
+        Me.DownloadCompleted = True
     End Sub
 
     ''' <summary>
