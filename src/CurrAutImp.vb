@@ -21,6 +21,7 @@ Public Class CurrAutImp
     Const ECBLink As String = "https://www.ecb.europa.eu/stats/eurofxref/eurofxref-daily.xml"
     Const ECB90Link As String = "https://www.ecb.europa.eu/stats/eurofxref/eurofxref-hist-90d.xml"
     Const ECBAllLink As String = "https://www.ecb.europa.eu/stats/eurofxref/eurofxref-hist.xml"
+    Const ECBRoot As String = "https://www.ecb.europa.eu"
 
     Private domOB As System.Xml.XmlDocument
     Private mNode As System.Xml.XmlNode
@@ -172,6 +173,8 @@ Public Class CurrAutImp
             End If
         End If
 
+        ' The setting ECB_ADDRESS, where set, stands for the ECB's root in the link.
+        If Environ("ECB_ADDRESS") <> "" Then XmlLink = Replace(XmlLink, ECBRoot, Environ("ECB_ADDRESS"))
         Dim wc As New SAFWebClient
 
         ''Create Temp Path.
