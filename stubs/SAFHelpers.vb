@@ -48,11 +48,11 @@ Namespace ServFunctions
         End Function
 
         ''' <summary>
-        ''' A date literal for a query: '2026-12-15', or #2026-12-15# for Access.
+        ''' A date literal for a query, as '2026-12-15'. The plug-in passes both flags False, and
+        ''' this stand-in writes that one form.
         ''' </summary>
         Public Shared Function SQLDate(Value As Date, WithTime As Boolean, ForAccess As Boolean) As String
-            Dim quote As String = If(ForAccess, "#", "'")
-            Return quote & Value.ToString(If(WithTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), CultureInfo.InvariantCulture) & quote
+            Return "'" & Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & "'"
         End Function
     End Class
 End Namespace

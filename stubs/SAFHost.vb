@@ -128,7 +128,7 @@ Public Class SAFTable
         Dim parts() As String = Criteria.Split("="c, 2)
         Dim value As Object = Row(parts(0).Trim())
         Dim literal As String = parts(1).Trim()
-        If literal.StartsWith("'") OrElse literal.StartsWith("#") Then literal = literal.Substring(1, literal.Length - 2).Replace("''", "'")
+        If literal.StartsWith("'") Then literal = literal.Substring(1, literal.Length - 2).Replace("''", "'")
         If TypeOf value Is Date Then Return CDate(value) = Date.Parse(literal, CultureInfo.InvariantCulture)
         Return String.Equals(Convert.ToString(value, CultureInfo.InvariantCulture), literal, StringComparison.OrdinalIgnoreCase)
     End Function
