@@ -88,6 +88,8 @@ Public Class CurrAutImp
         Dim tCode As String
 
         Ret = Nothing
+        ' The list of rates not imported is this run's alone.
+        mNotImported = ""
         wMsg = UIStrings.SStr(UIStrings.safStrings.str_ImpMessages)
         'Must Disable gdiWrapper
         If Not mCallback Is Nothing Then
@@ -180,6 +182,8 @@ Public Class CurrAutImp
         ''Create Temp Path.
         Dim tmpXmlPath As String
         tmpXmlPath = System.IO.Path.GetTempFileName
+        ' Only the name is used, with .xml added, so the empty file it creates goes.
+        System.IO.File.Delete(tmpXmlPath)
         tmpXmlPath = tmpXmlPath + ".xml"
 
 
@@ -201,7 +205,8 @@ Public Class CurrAutImp
         End If
 
         If wc.LastError <> "" Then
-            'An error occured, message and exit
+            'An error occured, message and exit. A failed download leaves its file behind.
+            System.IO.File.Delete(tmpXmlPath)
             If Not mCallback Is Nothing Then
                 mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_ErrOpenUrl) + vbCrLf + XmlLink + vbCrLf + wc.LastError, 48)
             End If
@@ -318,10 +323,13 @@ Public Class CurrAutImp
                                 currRate = ServFunctions.SAFServFunctions.Round((1 / (currRate)), 10)
 
                             Else 'other base currencies
-                                ' For any other base currency, the constant divided by the rate
-                                ' becomes the stored rate, and its inverse becomes the reverse
-                                ' rate. Both are rounded to 10 decimals.
-                                currRate = ServFunctions.SAFServFunctions.Round((15.6466 / (currRate)), 10)
+                                ' For any other base currency, its own rate on that day divided by
+                                ' the rate becomes the stored rate, and its inverse becomes the
+                                ' reverse rate. Both are rounded to 10 decimals.
+                                ecbRate = tNode.SelectSingleNode("gesmes:Cube[@currency='" + g_BaseCurrency + "']", mNsMgr).Attributes.GetNamedItem("rate").Value
+                                ecbRate = Replace(ecbRate, ",", Right(SAF.VB6Helper.VB6Helper.Vb6Format("0", "0."), 1))
+                                ecbRate = Replace(ecbRate, ".", Right(SAF.VB6Helper.VB6Helper.Vb6Format("0", "0."), 1))
+                                currRate = ServFunctions.SAFServFunctions.Round((CDbl(ecbRate) / (currRate)), 10)
                                 RConversionrate = ServFunctions.SAFServFunctions.Round((1 / (currRate)), 10)
                             End If
 
@@ -367,7 +375,7 @@ Public Class CurrAutImp
 
                                         'before modifying an adjustment record, ask the user wether or not its values should be overwritten
                                         If globalOverwrite = False Then
-                                            If mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_AskForOverwrite), 36) = MsgBoxResult.Yes Then IsReadOnly = True
+                                            If Not mCallback Is Nothing AndAlso mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_AskForOverwrite), 36) = MsgBoxResult.Yes Then IsReadOnly = True
                                             globalOverwrite = True
                                         End If
                                     End If
@@ -429,7 +437,7 @@ NextIteration:
                     messg.Dispose()
                     messg = Nothing
                 End If
-            Else
+            ElseIf Not mCallback Is Nothing Then
                 mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_CurrenciesImported), 64)
             End If
 

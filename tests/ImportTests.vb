@@ -20,15 +20,22 @@ Public Class ImportTests
         Assert.Equal({DayText(-3) & " 0.8 1.25", DayText(-2) & " 0.625 1.6"}, Rates(host, "USD"))
         Import(host, New Dialogs("-3", "-2", "y"))
         Assert.Equal({DayText(-3) & " 0.5 2", DayText(-2) & " 0.5 2"}, Rates(host, "USD"))
+
+        ' Without a callback, today alone: the row there is kept and the next currency written.
+        host = LoadHost("BaseCurrency 1", "Currency 1 EUR 0 0", "Currency 2 USD 0 0.01", "Currency 3 GBP 0 0.01", "Rate USD " & DayText(0) & " 0.95 1.05")
+        Publish("eurofxref-hist-90d.xml", "0 USD 2 GBP 0.8")
+        Import(host, Nothing)
+        Assert.Equal({DayText(0) & " 0.95 1.05"}, Rates(host, "USD"))
+        Assert.Equal({DayText(0) & " 1.25 "}, Rates(host, "GBP"))
     End Sub
 
     <Fact>
-    Public Sub RatesFromAnotherBaseAreTheConstantOverTheRate()
+    Public Sub RatesFromAnotherBaseAreItsRateOverTheRate()
         ' Without the field RFixedRate no reverse rate is written.
-        Dim host As SAFHost = LoadHost("BaseCurrency 2", "Currency 1 EUR 0 0", "Currency 2 EEK 0 0", "Currency 3 USD 0 0.01")
-        Publish("eurofxref-hist-90d.xml", "-2 USD 1.25")
+        Dim host As SAFHost = LoadHost("BaseCurrency 2", "Currency 1 EUR 0 0", "Currency 2 GBP 0 0", "Currency 3 USD 0 0.01")
+        Publish("eurofxref-hist-90d.xml", "-2 USD 1.25 GBP 0.8")
         Import(host, New Dialogs("-2", "-2"))
-        Assert.Equal({DayText(-2) & " 12.51728 "}, Rates(host, "USD"))
+        Assert.Equal({DayText(-2) & " 0.64 "}, Rates(host, "USD"))
     End Sub
 
     <Fact>
