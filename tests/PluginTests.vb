@@ -1,5 +1,3 @@
-Imports System.Threading
-
 Public Class PluginTests
 
     <Fact>
@@ -46,6 +44,6 @@ Public Class PluginTests
     End Sub
 
     Private Shared Sub WaitFor(wc As SAFWebClient)
-        Assert.True(SpinWait.SpinUntil(Function() wc.DownloadCompleted, 10000))
+        Assert.True(Threading.SpinWait.SpinUntil(Function() wc.DownloadCompleted, 10000))
     End Sub
 End Class
