@@ -144,8 +144,8 @@ Public Class CurrAutImp
             End If
         End If
 
-        Dim currenciesToImport As HashSet(Of String)
-        currenciesToImport = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim unknownCurrencies As HashSet(Of String)
+        unknownCurrencies = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
 
         ' Periods starting more than 90 days back need the full history file. Shorter ones use the
@@ -296,13 +296,13 @@ Public Class CurrAutImp
 
                         ' Codes not found in GRCurrency are remembered in this case-insensitive
                         ' set, so Find is not repeated for them on every day.
-                        If currenciesToImport.Contains(tCode) = False Then
+                        If unknownCurrencies.Contains(tCode) = False Then
                             ' Single quotes are doubled so the code can sit inside the quoted
                             ' filter.
                             If mCurOB.Find("Code = '" + Replace(tCode, "'", "''") + "'", SAFFindDirectionEnum.SAFFindFirst) = False Then
-                                If (currenciesToImport.Contains(tCode) = False) Then
+                                If (unknownCurrencies.Contains(tCode) = False) Then
                                     'Add Currency to hashSet
-                                    currenciesToImport.Add(tCode)
+                                    unknownCurrencies.Add(tCode)
                                 End If
                                 Continue For
                             End If
