@@ -40,7 +40,7 @@ Public Class SAFWebClient
     ''' All four results are reset before the download starts, so nothing from an earlier
     ''' download is read as this one's outcome.
     ''' </summary>
-    Public Overloads Sub DownLoadStringAsync(address As Uri)
+    Public Overloads Sub DownloadStringAsync(address As Uri)
         Me.DownloadCompleted = False
         Me.LastError = ""
         Me.Cancelled = False

@@ -31,12 +31,12 @@ Public Class PluginTests
         Assert.Equal("", wc.LastError)
         Assert.Equal("rates", IO.File.ReadAllText(file & ".copy"))
 
-        wc.DownLoadStringAsync(New Uri(file))
+        wc.DownloadStringAsync(New Uri(file))
         WaitFor(wc)
         Assert.Equal("rates", wc.DownloadStringResult)
 
         ' A failed download leaves its message, and no result.
-        wc.DownLoadStringAsync(New Uri(file & ".missing"))
+        wc.DownloadStringAsync(New Uri(file & ".missing"))
         WaitFor(wc)
         Assert.NotEqual("", wc.LastError)
         Assert.Equal("", wc.DownloadStringResult)
