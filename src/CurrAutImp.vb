@@ -67,10 +67,6 @@ Public Class CurrAutImp
     End Sub
 
     Private Function ImportData(SAFConnect As ISAFConnect, FileName As String) As Object Implements Mellaria.SAF.SAFPluginNET.ISAFImportExportNET.ImportData
-        Dim Ret As Object
-
-        Dim i As Integer
-
         Dim ImportMissingCurrRate As Boolean
         Dim tmp As String
         Dim wMsg As String
@@ -87,7 +83,6 @@ Public Class CurrAutImp
 
         Dim tCode As String
 
-        Ret = Nothing
         ' The list of rates not imported is this run's alone.
         mNotImported = ""
         wMsg = UIStrings.SStr(UIStrings.safStrings.str_ImpMessages)
@@ -191,9 +186,8 @@ Public Class CurrAutImp
 
         ' The download is polled until it completes. Notify returning False ends the import.
         While wc.DownloadCompleted = False
-            i = 1
             If Not mCallback Is Nothing Then
-                If mCallback.Notify(1, enuSAFNotifies.SAFAdd, UIStrings.SStr(UIStrings.safStrings.str_Loading), i) = False Then
+                If mCallback.Notify(1, enuSAFNotifies.SAFAdd, UIStrings.SStr(UIStrings.safStrings.str_Loading), 1) = False Then
                     GoTo ExitObject
                 End If
             End If
@@ -460,7 +454,7 @@ ExitObject:
         ' Clearing Err keeps error state left by the On Error Resume Next routines from outlasting
         ' this call.
         Err.Clear()
-        Return Ret
+        Return Nothing
     End Function
 
     Private Function IsHoliday(ByVal DateValue As Date) As Boolean
