@@ -68,7 +68,7 @@ Public Class CurrAutImp
 
     Private Function ImportData(SAFConnect As ISAFConnect, FileName As String) As Object Implements Mellaria.SAF.SAFPluginNET.ISAFImportExportNET.ImportData
         Dim ImportMissingCurrRate As Boolean
-        Dim tmp As String
+        Dim errMsg As String
         Dim wMsg As String
         Dim IsReadOnly As Boolean
         Dim globalOverwrite As Boolean
@@ -98,11 +98,11 @@ Public Class CurrAutImp
         End If
         'get user option on Import missing rate
         ImportMissingCurrRate = mSAFConnect.GetUserOption(mSAFConnect.UserID, "Import", "GRCurrency.ImportMissingRates", False)
-        tmp = UIStrings.SStr(UIStrings.safStrings.str_ErrInitCurrency)
+        errMsg = UIStrings.SStr(UIStrings.safStrings.str_ErrInitCurrency)
         If InitCurrency(SAFConnect) = False Then
             GoTo OnFailure
         Else
-            tmp = ""
+            errMsg = ""
         End If
         'Msg box should ask to enter the period of time for which rates should be imported
         'set initial value to today
@@ -243,7 +243,7 @@ Public Class CurrAutImp
 
             g_useReverseRate = True
             lastErr = ""
-            tmp = UIStrings.SStr(UIStrings.safStrings.str_ErrImport)
+            errMsg = UIStrings.SStr(UIStrings.safStrings.str_ErrImport)
             '
             'open the currency object and initialize the subcollection
             mCurOB = mSAFConnect.Parent.InitObject("GRCurrency", "Code", "", "", SAFTypeLib.SAFRecordSetType.SAFServerRecordSet)
@@ -417,7 +417,7 @@ NextIteration:
                     ' as the error text through OnFailure instead of a dialog.
                     If mProperties.Exists("FromScript") Then
                         If ServFunctions.SAFServFunctions.get_ParamsValue(mProperties, New String() {"FromScript"}) Then
-                            tmp = mNotImported
+                            errMsg = mNotImported
                             GoTo OnFailure
                         End If
                     End If
@@ -435,17 +435,17 @@ NextIteration:
                 mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_CurrenciesImported), 64)
             End If
 
-            tmp = ""
+            errMsg = ""
         Catch ex As Exception
-            tmp = ex.Message
+            errMsg = ex.Message
         End Try
 
-' This is also reached after a successful run with tmp empty, in which case nothing is shown.
+' This is also reached after a successful run with errMsg empty, in which case nothing is shown.
 OnFailure:
-        If tmp <> "" Then
+        If errMsg <> "" Then
             If Not mCallback Is Nothing Then
                 mCallback.Notify(124, enuSAFNotifies.SAFTitle, " ")
-                mCallback.MsgBox(124, tmp + vbCrLf + Err.Description, 48)
+                mCallback.MsgBox(124, errMsg + vbCrLf + Err.Description, 48)
             End If
         End If
 
